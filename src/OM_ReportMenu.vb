@@ -245,10 +245,10 @@ Partial Public Class OM_ReportMenu
     Public Function FnRtnListItem(ByVal strPurpose As String, ByVal strXml As String) As String
         Dim dsListItem As New DataSet
         dsListItem = New DataSet
-        ' ObjWELNONO is initialised before each lookup. Only the purpose is passed, and the
-        ' other three filters are Nothing.
+        ' ObjWELNONO is initialised before each lookup. The purpose serves as the connection key
+        ' as well, and the two filters are Nothing.
         ObjWELNONO.FuncInitComp()
-        dsListItem = ObjWELNONO.FnRtnListItem(strPurpose, Nothing, Nothing, Nothing)
+        dsListItem = ObjWELNONO.FnRtnListItem(strPurpose, strPurpose, Nothing, Nothing)
         FnRtnListItem = objTDll.FnDSToXML(dsListItem)
     End Function
 

@@ -368,9 +368,11 @@ Public Class Report
         rs.Credentials = New System.Net.NetworkCredential(strNCUserName, strNCPassword, strNCDomainName)
 
         strConn = objBConfg.GetCnStr
+        objTxn.FuncCreateConnection(StrUnqId, strConn)
 
         StrTxnFlg = "Y"
         result1 = objReports.FnGetdataForRptCode(StrUnqId, strReportCode)
+        objTxn.FuncCloseConnection(StrUnqId)
         StrTxnFlg = "N"
         ' A status of "0" ends the call at once with Nothing as the result.
         If result1(0) = RTN_OK Then
