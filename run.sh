@@ -3,7 +3,7 @@
 DIR="$(cd "$(dirname "$0")" && pwd)"
 EXE="$DIR/example/bin/Release/net48/Example.exe"
 if [ ! -f "$EXE" ] || [ -n "$(find "$DIR/src" "$DIR/stubs" "$DIR/example" -newer "$EXE" -type f -not -path '*/bin/*' -not -path '*/obj/*')" ]; then
-    dotnet build "$DIR/example" -c Release -nologo -v q -clp:ErrorsOnly >&2 || exit 1
+    dotnet build "$DIR/example" -c Release -nologo -v q -clp:"ErrorsOnly;NoSummary" >&2 || exit 1
 fi
 "$DIR/db.sh" || exit 1
 exec mono "$EXE" "$@"

@@ -17,7 +17,7 @@ Module Program
                 Dim objParamType As Type = objParams(i).ParameterType
                 If objParamType.IsByRef Then objParamType = objParamType.GetElementType()
                 If i + 2 >= args.Length Then
-                    objArgs(i) = objParams(i).DefaultValue
+                    objArgs(i) = If(objParams(i).IsOptional, objParams(i).DefaultValue, Nothing)
                     Continue For
                 End If
                 Dim strArg As String = args(i + 2)
