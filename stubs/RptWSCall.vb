@@ -21,8 +21,7 @@ Namespace WELNONO.RptWSCall
     End Class
 
     Public Class ParameterValue
-        Public Property Name As String
-        Public Property Value As String
+        Inherits RptWSExecCall.ParameterValue
     End Class
 
     Public Class Warning
