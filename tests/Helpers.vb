@@ -5,14 +5,7 @@ Imports MySqlConnector
 ' Rows the tests insert, and the messages they send, as the framework would.
 Module Helpers
     Sub Exec(ByVal strSql As String, ByVal ParamArray Values() As Object)
-        Using objConn As New MySqlConnection(ConfigurationManager.ConnectionStrings("WELNONO").ConnectionString)
-            objConn.Open()
-            Dim objCmd As New MySqlCommand(strSql, objConn)
-            For i As Integer = 0 To Values.Length - 1
-                objCmd.Parameters.AddWithValue("@p" & i, Values(i))
-            Next
-            objCmd.ExecuteNonQuery()
-        End Using
+        Scalar(strSql, Values)
     End Sub
 
     Function Scalar(ByVal strSql As String, ByVal ParamArray Values() As Object) As Object
