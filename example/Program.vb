@@ -1,7 +1,7 @@
 ' The start: does the framework's part. Creates WELNONO.OM_Reports.CLASS, calls METHOD with the
 ' arguments converted to its parameter types, and prints what comes back, then any ByRef argument
 ' that changed. file:PATH stands for that file's text; a DataSet parameter reads its file as XML;
-' a String() parameter splits its argument on "|".
+' a String() parameter splits its argument on "|"; an empty argument gives a value type its default.
 Imports System.IO
 Imports System.Reflection
 
@@ -30,7 +30,7 @@ Module Program
                     If objParamType Is GetType(String()) Then
                         objArgs(i) = strArg.Split("|"c)
                     Else
-                        objArgs(i) = Convert.ChangeType(strArg, objParamType)
+                        objArgs(i) = If(strArg = "" AndAlso objParamType.IsValueType, Nothing, Convert.ChangeType(strArg, objParamType))
                     End If
                 End If
                 strBefore(i) = FnText(objArgs(i))
