@@ -12,7 +12,7 @@ Namespace WELNONO.RptWSCall
                 ByRef strEncoding As String, ByRef strMimeType As String, ByRef objParametersUsed() As ParameterValue, _
                 ByRef objWarnings() As Warning, ByRef strStreamIDs() As String) As Byte()
             SessionHeaderValue.SessionId = Guid.NewGuid().ToString()
-            Return RptWSExecCall.RenderedDocument.Make(strReport, strFormat, objParameters.Select(Function(p) p.Name & "=" & p.Value))
+            Return RptWSExecCall.RenderedDocument.Make(strReport, strFormat, objParameters)
         End Function
     End Class
 

@@ -26,7 +26,7 @@ Namespace WELNONO.RptWSExecCall
         Public Function Render(ByVal strFormat As String, ByVal strDeviceInfo As String, ByRef strExtension As String, _
                 ByRef strEncoding As String, ByRef strMimeType As String, ByRef objWarnings() As Warning, ByRef strStreamIDs() As String) As Byte()
             objInfo.ExecutionDateTime = Now
-            Return RenderedDocument.Make(objInfo.ReportPath, strFormat, Parameters.Select(Function(p) p.Name & "=" & p.Value))
+            Return RenderedDocument.Make(objInfo.ReportPath, strFormat, Parameters)
         End Function
 
         Public Function GetExecutionInfo() As ExecutionInfo
@@ -56,8 +56,8 @@ Namespace WELNONO.RptWSExecCall
 
     ' The document both stand-ins render: the report path, the format and a line a parameter.
     Friend Module RenderedDocument
-        Function Make(ByVal strReport As String, ByVal strFormat As String, ByVal strParameters As IEnumerable(Of String)) As Byte()
-            Return Encoding.UTF8.GetBytes("Report: " & strReport & vbLf & "Format: " & strFormat & vbLf & String.Join(vbLf, strParameters) & vbLf)
+        Function Make(ByVal strReport As String, ByVal strFormat As String, ByVal objParameters As IEnumerable(Of ParameterValue)) As Byte()
+            Return Encoding.UTF8.GetBytes("Report: " & strReport & vbLf & "Format: " & strFormat & vbLf & String.Join(vbLf, objParameters.Select(Function(p) p.Name & "=" & p.Value)) & vbLf)
         End Function
     End Module
 End Namespace
