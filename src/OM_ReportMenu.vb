@@ -229,11 +229,10 @@ Partial Public Class OM_ReportMenu
 
 
     Public Function FnAppenMsgSet(ByRef StrXML As String, ByVal StrBtnType As String, ByVal StrDefFocus As String, ByVal StrDefEvent As String)
-        ' Every "</ERRMSG>" is removed first and put back only with a MSGBOXSET block, so an
-        ' empty StrBtnType leaves the message without its closing tag. The result comes back
-        ' through StrXML.
-        StrXML = Replace(StrXML, "</ERRMSG>", "")
+        ' With a StrBtnType, every "</ERRMSG>" is removed and put back after a MSGBOXSET block;
+        ' an empty StrBtnType leaves the message as it is. The result comes back through StrXML.
         If StrBtnType <> "" Then
+            StrXML = Replace(StrXML, "</ERRMSG>", "")
             StrXML = StrXML & "<MSGBOXSET>" & _
                 "<BTNTYPE>" & StrBtnType & "</BTNTYPE>" & _
                 "<DEFFOCUS>" & StrDefFocus & "</DEFFOCUS>" & _

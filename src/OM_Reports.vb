@@ -168,16 +168,16 @@ Partial Public Class OM_Report
                     dsnew.Tables("TBLCONTROL").Rows(0)("FromDate") = "01-01-1900"
                     dsnew.Tables("TBLCONTROL").Rows(0)("ToDate") = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
                 End If
-                ' An empty product ID leaves the value from the screen unchanged. Row 0 must exist
-                ' in the lookup result.
-                If dsprd.Tables("Table").Rows(0)("PrdID") Is Nothing Or dsprd.Tables("Table").Rows(0)("PrdID") = "" Then
+                ' A null or empty product ID leaves the value from the screen unchanged. Row 0 must
+                ' exist in the lookup result.
+                If IsDBNull(dsprd.Tables("Table").Rows(0)("PrdID")) OrElse dsprd.Tables("Table").Rows(0)("PrdID") = "" Then
                 Else
                     dsnew.Tables("TBLCONTROL").Rows(0)("PrdID") = dsprd.Tables("Table").Rows(0)("PrdID")
                 End If
                 ' DPrdID is copied only when both the screen and the lookup result have that
-                ' column, and only when the value is not empty.
+                ' column, and only when the value is not null or empty.
                 If dsnew.Tables("TBLCONTROL").Columns.Contains("DPrdID") And dsprd.Tables("Table").Columns.Contains("DPrdID") Then
-                    If dsprd.Tables("Table").Rows(0)("DPrdID") Is Nothing Or dsprd.Tables("Table").Rows(0)("DPrdID") = "" Then
+                    If IsDBNull(dsprd.Tables("Table").Rows(0)("DPrdID")) OrElse dsprd.Tables("Table").Rows(0)("DPrdID") = "" Then
                     Else
                         dsnew.Tables("TBLCONTROL").Rows(0)("DPrdID") = dsprd.Tables("Table").Rows(0)("DPrdID")
                     End If
@@ -296,7 +296,7 @@ Partial Public Class OM_Report
     End Function
     Public Function FnCallFrmUIEvent(ByVal strXmlMsg As String, ByVal CtlID As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Try
-            Dim ValueArray() As String
+            Dim ValueArray() As String = {"-1", ""}
             Dim SQL As String
             Dim ds1 As New DataSet
             Dim strValue, strFMID, strSQL As String
@@ -380,8 +380,9 @@ Partial Public Class OM_Report
                 FnDBSet(strCVMId, "A", "DDP")
 
             End If
-
+            Return New String() {"-1", objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)}
         Catch ex As Exception
+            Throw
         Finally
             If TxnFlag = True Then
                 objDATxn.FuncRollbackTransaction(strUnqID)
@@ -397,7 +398,7 @@ Partial Public Class OM_Report
         Dim BankID As String
         Dim PK_Id As String
         Dim strvalues(2) As String
-        Dim strvalues1(2) As String
+        Dim strvalues1() As String = {"-1", "", ""}
         Dim values(1) As String
         Try
             FnAssgnEvToStr(strXmlMsg, ColnEntVar, dsobj)
@@ -425,18 +426,22 @@ Partial Public Class OM_Report
                 strvalues = objReports.FnUpdateNonPrintedValues(CInt(PK_Id))
                 strvalues1 = objReports.FnGetSelectGridValues(BrId, PrdID, AcctID, BankID)
 
-                ' A status of "0" from the grid read adds the V017 validation message.
+                ' A status of "0" from the grid read adds the V017 validation message; otherwise the
+                ' reloaded grid goes to DataGrid1.
                 If strvalues1(0) = "0" Then
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")
                     strvalues1(1) = strerrmsg
                     strerrmsg = strvalues1(1)
                     strvalues1(0) = "0"
+                Else
+                    ds.Tables("TBLCONTROLDEF").Rows(0)("DataGrid1") = objTDll.FnXMLInAttrFrmt(objTDll.FnXMLToDS(strvalues1(1), ""))
                 End If
             End If
-            Return strvalues1
+            Return New String() {strvalues1(0), objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)}
 
         Catch ex As Exception
+            Throw
         Finally
             If TxnFlag = True Then
                 objDATxn.FuncRollbackTransaction(strUnqID)

@@ -168,12 +168,13 @@ Public Class Report
                 ISDSExists = dsReportPath.Tables(0).Rows(0).Item("isDSreq")
             End If
         End If
-        ' The array holds one entry per caller parameter. When isDSreq is "Y" and parameters were
-        ' given, it grows by one for the connection string.
+        ' The array holds one entry per caller parameter. When isDSreq is "Y", it grows by one for
+        ' the connection string.
         ReDim ParametersDs(intParams)
         If ISDSExists = "Y" Then
             If IsNothing(strParameters) = True Then
-                intParams = 0
+                intParams = -1
+                ReDim ParametersDs(0)
             Else
                 intParams = strParameters.Length - 1
                 ReDim Preserve ParametersDs(UBound(ParametersDs) + 1)
@@ -274,8 +275,7 @@ Public Class Report
         '''Report is rendered as a Byte array to the WebApp.
 
         Try
-            ' A SoapException is only written to the console. The result then stays Nothing, the
-            ' write below fails, the empty handler absorbs it, and the function returns Nothing.
+            ' A SoapException is written to the console and thrown on to the caller.
             result = rsExec.Render(format, devInfo, historyInfo, encoding, mimeType, warnings, streamIDs)
 
             executionInfo = rsExec.GetExecutionInfo()
@@ -284,24 +284,24 @@ Public Class Report
         Catch e As SoapException
 
             Console.WriteLine(e.Detail.OuterXml)
+            Throw
         End Try
         Try
             ''''Create a FileInfo object for the report file and read the file from the disk incase we want to serve it.
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
             End If
-            Dim fs As FileStream = File.Create(filepath, result.Length)
-
-            fs.Write(result, 0, result.Length)
-            fs.Close()
-            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
-                ObjIMP.Logoff()
-            End If
+            Using fs As FileStream = File.Create(filepath, result.Length)
+                fs.Write(result, 0, result.Length)
+            End Using
             Return ReportPath1
         Catch eStream As System.Exception
             ' The user might not have permission to access this folder.
-
+            Throw
         Finally
+            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
+                ObjIMP.Logoff()
+            End If
             rsExec = Nothing
             result = Nothing
             executionInfo = Nothing
@@ -382,6 +382,7 @@ Public Class Report
         Try
             rstCommon = objTheDll.FnXMLToDS(result1(1))
         Catch
+            Throw
         End Try
 
 
@@ -415,6 +416,7 @@ Public Class Report
                 If StrTxnFlg = "Y" Then
                     objTxn.FuncCloseConnection(StrUnqId)
                 End If
+                Throw
             End Try
         End If
         Dim oFileStream As System.IO.FileStream
@@ -425,10 +427,6 @@ Public Class Report
 
             oFileStream = System.IO.File.Create(strOutputFilePath, result.Length)
             oFileStream.Write(result, 0, result.Length)
-            oFileStream.Close()
-            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
-                ObjIMP.Logoff()
-            End If
             ' The caller gets a fixed relative path built from the title, not the folder written
             ' to. "Stock" gives "\welnono\RegularReports\Stock.PDF".
             strOutputFilePath = "\welnono\RegularReports\" + RptTitle.Trim + "." & "PDF"
@@ -437,6 +435,11 @@ Public Class Report
             ' Any failure while writing is logged to the TTErrorLog event source, and the function
             ' returns Nothing.
             EventLog.WriteEntry("TTErrorLog", Ex.Message)
+        Finally
+            If Not oFileStream Is Nothing Then oFileStream.Close()
+            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
+                ObjIMP.Logoff()
+            End If
         End Try
     End Function
 

@@ -69,6 +69,9 @@ Public Class ReportMenuTests
         Call New OM_ReportMenu().FnAppenMsgSet(strXml, "YN", "btnYes", "Click")
         Assert.Equal("<ERRMSG><MSG><CODE>V017</CODE></MSG><MSGBOXSET><BTNTYPE>YN</BTNTYPE><DEFFOCUS>btnYes</DEFFOCUS>" & _
             "<DEFEVENT>Click</DEFEVENT></MSGBOXSET></ERRMSG>", strXml)
+        strXml = "<ERRMSG></ERRMSG>"
+        Call New OM_ReportMenu().FnAppenMsgSet(strXml, "", "", "")
+        Assert.Equal("<ERRMSG></ERRMSG>", strXml)
     End Sub
 
     <Fact>

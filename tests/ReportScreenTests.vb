@@ -48,10 +48,12 @@ Public Class ReportScreenTests
     End Sub
 
     <Fact>
-    Public Sub BtnFetch_WithNoChequesGivesV017()
+    Public Sub BtnFetch_WithNoChequesGivesV017AndOtherControlsTheScreen()
         Dim strResult() As String = New OM_Report().FnCallFrmUIEvent(ChqMsg(NewId(), "BK1"), "btnFetch", "Click")
         Assert.Equal("0", strResult(0))
         Assert.Equal("No records found.", XPathText(strResult(1), "/MESSAGE/ERRMSG/MSG[CODE='V017']/TEXT"))
+        strResult = New OM_Report().FnCallFrmUIEvent(ChqMsg("B9", "BK1"), "btnClear", "Click")
+        Assert.Equal({"-1", "B9"}, {strResult(0), XPathText(strResult(1), "/MESSAGE/DETAIL/TBLCONTROL/BrID")})
     End Sub
 
     <Fact>
@@ -63,18 +65,20 @@ Public Class ReportScreenTests
         Dim strResult() As String = objScreen.FnCallUpdateUIEvent(ChqMsg(strBrId, "BK1", intFirst), "btnPrint", "Click")
         Assert.Equal("-1", strResult(0))
         Assert.Equal("Y", Scalar("SELECT Printed FROM dbo.SAM_tPdcChequeDetls WHERE PK_ID = @p0", intFirst))
-        Assert.Equal(CStr(intSecond), XPathText(strResult(1), "/NewDataSet/Table/PK_ID"))
-        Assert.Equal(1, XPathCount(strResult(1), "/NewDataSet/Table"))
+        Dim strGrid As String = XPathText(strResult(1), "/MESSAGE/DETAIL/TBLCONTROLDEF/DataGrid1")
+        Assert.Equal(1, XPathCount(strGrid, "/NewDataSet/Table[@PK_ID=" & intSecond & "]"))
         strResult = objScreen.FnCallUpdateUIEvent(ChqMsg(strBrId, "BK1", intSecond), "btnPrint", "Click")
         Assert.Equal("0", strResult(0))
-        Assert.Equal("V017", XPathText(strResult(1), "/ERRMSG/MSG/CODE"))
+        Assert.Equal("V017", XPathText(strResult(1), "/MESSAGE/ERRMSG/MSG/CODE"))
+        Assert.ThrowsAny(Of Exception)(Function() objScreen.FnCallUpdateUIEvent(ChqMsg(strBrId, "BK1", ""), "btnPrint", "Click"))
     End Sub
 
     <Fact>
     Public Sub BtnFetchAssign_SavesTheHiddenButtonsId()
         Dim strBankId As String = NewId()
-        Assert.Null(New OM_Report().FnCallAssignUIEvent(ChqMsg("B1", strBankId), "btnFetch", "Click"))
+        Assert.Equal("-1", New OM_Report().FnCallAssignUIEvent(ChqMsg("B1", strBankId), "btnFetch", "Click")(0))
         Assert.Equal("A|DDP", Scalar("SELECT CONCAT(FrmMode, '|', SetType) FROM dbo.SAM_tRptDBSet WHERE CVMId = @p0", "CVM" & strBankId))
+        Assert.ThrowsAny(Of Exception)(Function() New OM_Report().FnCallAssignUIEvent(Msg(""), "btnFetch", "Click"))
     End Sub
 
     <Fact>

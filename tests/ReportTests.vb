@@ -29,12 +29,17 @@ Public Class ReportTests
         Assert.EndsWith(strTitle & "U7.doc", New Report().ViewReport("K" & NewId(), AddReport(strTitle, "WORD", Nothing), "U7", {"@Region=North"}))
         Assert.Equal({"Report: /WELNONOReports/Sales.rdl", "Format: WORD", "Region=North"}, File.ReadAllLines(FilePath & strTitle & "U7.doc"))
         Assert.EndsWith(strTitle & "U7.xls", New Report().ViewReport("K" & NewId(), AddReport(strTitle, "EXCEL", "N"), "U7"))
+        Call New Report().ViewReport("K" & NewId(), AddReport(strTitle, "PDF", "Y"), "U7")
+        Assert.StartsWith("p_ConString=", File.ReadAllLines(FilePath & strTitle & "U7.PDF")(2))
     End Sub
 
     <Fact>
-    Public Sub ViewReport_UnknownCodeRaises()
+    Public Sub ViewReport_UnknownCodeOrUnwritableFileRaises()
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() New Report().ViewReport("K" & NewId(), "R" & NewId(), "U7"))
         Assert.Equal("ReportCode is not valid.", ex.Message)
+        Dim strTitle As String = "Dir" & NewId()
+        Directory.CreateDirectory(FilePath & strTitle & "U7.PDF")
+        Assert.ThrowsAny(Of Exception)(Function() New Report().ViewReport("K" & NewId(), AddReport(strTitle, "PDF", "N"), "U7"))
     End Sub
 
     <Fact>
