@@ -191,18 +191,18 @@ Partial Public Class OM_Report
     End Function
     Public Function strUniID() As String
         Try
-            Dim sKeyCd As String
-            Dim sTaskName As String
+            Dim sScrID As String
+            Dim sUsrID As String
             Dim sBusDt As String
             Dim sDtTime As String
             Dim sUniquekey As String
-            sKeyCd = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
-            sTaskName = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            sScrID = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
+            sUsrID = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             sBusDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             sDtTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             ' The key is user, screen and date-time. Spaces are removed, so "U1", "S2" and "T 3"
             ' give "U1S2T3".
-            sUniquekey = sTaskName & sKeyCd & sDtTime
+            sUniquekey = sUsrID & sScrID & sDtTime
             sUniquekey = Replace(sUniquekey, " ", "")
             Return sUniquekey
         Catch ex As Exception
@@ -391,7 +391,7 @@ Partial Public Class OM_Report
         End Try
     End Function
 
-    Public Function FnCallUpdateUIEvent(ByVal strXmlMsg As String, ByVal CtgId As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
+    Public Function FnCallUpdateUIEvent(ByVal strXmlMsg As String, ByVal CtlID As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Dim BrId As String
         Dim PrdID As String
         Dim AcctID As String
@@ -406,7 +406,7 @@ Partial Public Class OM_Report
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             ' Only btnPrint is handled. It marks the selected cheque and then reloads the grid for
             ' the same branch, product, account and bank.
-            If CtgId = "btnPrint" Then
+            If CtlID = "btnPrint" Then
 
                 Dim ActCode, ptype, BankCode, Chq_No, Description, Status, Date1, Date2, Date3, strNoteRadio As String
 
