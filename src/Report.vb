@@ -118,14 +118,14 @@ Public Class Report
         Dim intParams As Integer
         Dim i As Integer
         Dim rstCommon As DataSet
-        Dim dsReportPath As New DataSet
+        Dim dsIsDSReq As New DataSet
         Dim executionInfo As WELNONO.RptWSExecCall.ExecutionInfo
         Dim executionHeader As WELNONO.RptWSExecCall.ExecutionHeader
         Dim devInfo As String
         Dim historyInfo As String
         Dim paramValue() As WELNONO.RptWSExecCall.ParameterValue
-        Dim muID As String
-        Dim ParametersDs() As WELNONO.RptWSExecCall.ParameterValue
+        Dim strRptServerPath As String
+        Dim ReportParameters() As WELNONO.RptWSExecCall.ParameterValue
         Dim executionID As String
         result = Nothing
         Me.strConn = objBConfg.GetCnStr
@@ -163,28 +163,28 @@ Public Class Report
 
         ' isDSreq is read only when the lookup status is "-1"; a DBNull value keeps it at "N".
         If ResultIsDS(0) = "-1" Then
-            dsReportPath = objTheDll.FnXMLToDS(ResultIsDS(1))
-            If Not IsDBNull(dsReportPath.Tables(0).Rows(0).Item("isDSreq")) Then
-                ISDSExists = dsReportPath.Tables(0).Rows(0).Item("isDSreq")
+            dsIsDSReq = objTheDll.FnXMLToDS(ResultIsDS(1))
+            If Not IsDBNull(dsIsDSReq.Tables(0).Rows(0).Item("isDSreq")) Then
+                ISDSExists = dsIsDSReq.Tables(0).Rows(0).Item("isDSreq")
             End If
         End If
         ' The array holds one entry per caller parameter. When isDSreq is "Y", it grows by one for
         ' the connection string.
-        ReDim ParametersDs(intParams)
+        ReDim ReportParameters(intParams)
         If ISDSExists = "Y" Then
             If IsNothing(strParameters) = True Then
                 intParams = -1
-                ReDim ParametersDs(0)
+                ReDim ReportParameters(0)
             Else
                 intParams = strParameters.Length - 1
-                ReDim Preserve ParametersDs(UBound(ParametersDs) + 1)
+                ReDim Preserve ReportParameters(UBound(ReportParameters) + 1)
             End If
         Else
             If IsNothing(strParameters) = True Then
                 intParams = -1
             Else
                 intParams = strParameters.Length - 1
-                ReDim Preserve ParametersDs(UBound(ParametersDs))
+                ReDim Preserve ReportParameters(UBound(ReportParameters))
             End If
         End If
         ' StrTxnFlg is "Y" only while the report data is fetched. The connection is closed before
@@ -220,28 +220,28 @@ Public Class Report
                 reportPath = CStr(rstCommon.Tables(0).Rows(0).Item("ReportFile"))
             End If
             'Appending path to report in Application root directory.
-            muID = ConfigurationSettings.AppSettings.Get("RptServerPath")
+            strRptServerPath = ConfigurationSettings.AppSettings.Get("RptServerPath")
             ' The server path is "/" followed by RptServerPath and ReportFile as stored, with no
             ' separator added. When ReportFile is DBNull, only "/" and RptServerPath remain.
-            reportPath = "/" & muID & reportPath
+            reportPath = "/" & strRptServerPath & reportPath
         End If
 
         ' Each entry reads as prefix, name, "=", value. The first character is dropped from the
         ' name and the value stops at the next "=", so "@Region=North" gives Region and North. An
         ' entry without "=" raises IndexOutOfRangeException.
         For i = 0 To intParams
-            ParametersDs(i) = New WELNONO.RptWSExecCall.ParameterValue
-            ParametersDs(i).Name = strParameters(i).Split("=")(0)
-            ParametersDs(i).Name = Right(ParametersDs(i).Name, ParametersDs(i).Name.Length - 1)
-            ParametersDs(i).Value = strParameters(i).Split("=")(1)
+            ReportParameters(i) = New WELNONO.RptWSExecCall.ParameterValue
+            ReportParameters(i).Name = strParameters(i).Split("=")(0)
+            ReportParameters(i).Name = Right(ReportParameters(i).Name, ReportParameters(i).Name.Length - 1)
+            ReportParameters(i).Value = strParameters(i).Split("=")(1)
         Next
 
         ' After the loop i is one past the last caller parameter, so this fills the slot added
         ' above. With three parameters, indices 0 to 2 hold them and index 3 gets p_ConString.
         If ISDSExists = "Y" Then
-            ParametersDs(i) = New WELNONO.RptWSExecCall.ParameterValue
-            ParametersDs(i).Name = "p_ConString"
-            ParametersDs(i).Value = strConn
+            ReportParameters(i) = New WELNONO.RptWSExecCall.ParameterValue
+            ReportParameters(i).Name = "p_ConString"
+            ReportParameters(i).Value = strConn
         End If
         Dim credentials() As WELNONO.RptWSExecCall.DataSourceCredentials = Nothing
         Dim showHideToggle As String = Nothing
@@ -262,7 +262,7 @@ Public Class Report
         executionInfo = rsExec.LoadReport(reportPath, historyID)
 
         ' The 300000 ms timeout is set after this call, so it governs rendering, not loading.
-        rsExec.SetExecutionParameters(ParametersDs, "en-us")
+        rsExec.SetExecutionParameters(ReportParameters, "en-us")
         '''Set the timeout for report execution.
         rsExec.Timeout = 300000
         '''Retrieve the sessionID value    
@@ -325,7 +325,7 @@ Public Class Report
         'Added decrypt functionality on 2012-08-15.
         strNCPassword = objDecrypt.TripleDESDecode(strNCPassword, "YOUR_DECRYPTION_KEY")
         strNCDomainName = ConfigurationSettings.AppSettings.Get("NCDomain")
-        Dim objReportEngine As New clsTaskStatusUpdation
+        Dim objTaskStatus As New clsTaskStatusUpdation
         Dim i As Integer
         Dim intParams As Integer
         If IsNothing(strParameters) = True Then
@@ -335,15 +335,15 @@ Public Class Report
         End If
         Dim ReportName As String
         Dim ReportPath1 As String
-        Dim ParametersDs(intParams) As WELNONO.RptWSCall.ParameterValue
+        Dim ReportParameters(intParams) As WELNONO.RptWSCall.ParameterValue
         For i = 0 To intParams
-            ParametersDs(i) = New WELNONO.RptWSCall.ParameterValue
+            ReportParameters(i) = New WELNONO.RptWSCall.ParameterValue
             ' Unlike ViewReport, the text before "=" is kept whole as the parameter name.
-            ParametersDs(i).Name = strParameters(i).Split("=")(0)
-            ParametersDs(i).Value = strParameters(i).Split("=")(1)
+            ReportParameters(i).Name = strParameters(i).Split("=")(0)
+            ReportParameters(i).Value = strParameters(i).Split("=")(1)
         Next
         ' At least one parameter is needed, because the first one's value is read here.
-        ReportName = ParametersDs(0).Value
+        ReportName = ReportParameters(0).Value
         Dim format As String = "HTML"
         Dim deviceInfo As String = "<DeviceInfo><Toolbar>False</Toolbar></DeviceInfo>"
         Dim historyID As String = Nothing
@@ -361,7 +361,7 @@ Public Class Report
         Dim rstCommon As New DataSet
         Const RTN_OK = "0"
         Dim fullpath As String
-        Dim MUID As String
+        Dim strRptServerPath As String
 
         rs.SessionHeaderValue = sessionHeader
         ' This path always sends user, password and domain, whatever AuthType says.
@@ -406,11 +406,11 @@ Public Class Report
                 fullpath = CStr(rstCommon.Tables(0).Rows(0).Item("ReportFile"))
             End If
             'Appending path to report in Application root directory.
-            MUID = ConfigurationSettings.AppSettings.Get("RptServerPath")
-            fullpath = "/" & MUID & fullpath
+            strRptServerPath = ConfigurationSettings.AppSettings.Get("RptServerPath")
+            fullpath = "/" & strRptServerPath & fullpath
 
             Try
-                result = rs.Render(fullpath, format, historyID, deviceInfo, ParametersDs, credentials, showHideToggle, mimeType, encoding, parametersUsed, warnings, streamIDs)
+                result = rs.Render(fullpath, format, historyID, deviceInfo, ReportParameters, credentials, showHideToggle, mimeType, encoding, parametersUsed, warnings, streamIDs)
                 sessionHeader.SessionId = rs.SessionHeaderValue.SessionId
             Catch ex As SoapException
                 If StrTxnFlg = "Y" Then
