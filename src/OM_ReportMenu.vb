@@ -205,8 +205,6 @@ Partial Public Class OM_ReportMenu
         Dim DetailDs As New DataSet
         Dim strTreeParent As String
         Dim strReturn(2) As String
-        Dim strXml As String
-        strXml = strXmlMsg
         Dim strMenuId As String
         DetailDs.DataSetName = "DETAIL"
         objxml.FuncGetXMLString(strXmlMsg, HeaderCol, DetailDs)
@@ -218,7 +216,7 @@ Partial Public Class OM_ReportMenu
         ' must already exist.
         If Trim(strMenuId) <> "" Then
             strStoredProName = DetailDs.Tables("TBLCONTROL").Rows(0)("StoredProcName")
-            DetailDs.Tables(0).Rows(0).Item("TreeValue_TreeData") = GetXMLData(strXml, strStoredProName)
+            DetailDs.Tables(0).Rows(0).Item("TreeValue_TreeData") = GetXMLData(strXmlMsg, strStoredProName)
 
         End If
 
@@ -243,7 +241,6 @@ Partial Public Class OM_ReportMenu
 
     Public Function FnRtnListItem(ByVal strPurpose As String, ByVal strXml As String) As String
         Dim dsListItem As New DataSet
-        dsListItem = New DataSet
         ' ObjWELNONO is initialised before each lookup. The purpose serves as the connection key
         ' as well, and the two filters are Nothing.
         ObjWELNONO.FuncInitComp()

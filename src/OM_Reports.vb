@@ -255,7 +255,6 @@ Partial Public Class OM_Report
         Dim Assign As Boolean
         Dim CollName As New Collection
         Try
-            dsListItem = New DataSet
             ObjWELNONO.FuncInitComp()
             ' The XML must be parsed into ColnEntVar before strUniID is called, because strUniID
             ' builds its key from ColnEntVar.
@@ -342,8 +341,6 @@ Partial Public Class OM_Report
                     ' The message text is read in the language taken from evUsrBrwLang, or "en-US"
                     ' if that value was never assigned.
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")
-                    ValueArray(1) = strerrmsg
-                    strerrmsg = ValueArray(1)
                     ValueArray(0) = "0"
                 End If
             End If
@@ -431,9 +428,6 @@ Partial Public Class OM_Report
                 If strvalues1(0) = "0" Then
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")
-                    strvalues1(1) = strerrmsg
-                    strerrmsg = strvalues1(1)
-                    strvalues1(0) = "0"
                 Else
                     ds.Tables("TBLCONTROLDEF").Rows(0)("DataGrid1") = objTDll.FnXMLInAttrFrmt(objTDll.FnXMLToDS(strvalues1(1), ""))
                 End If
